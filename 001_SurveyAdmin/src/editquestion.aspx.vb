@@ -1,0 +1,361 @@
+Imports SurveyAdminLogic
+Imports System.web.UI.WebControls
+Imports System.Xml
+Imports System.IO
+
+''' <summary>
+''' Create-or-edit page for one survey question. The question id, text and type are kept in session
+''' between requests. Session "Code" carries a validation or duplicate error back to this page.
+''' </summary>
+Public Class [EditQuestionPage]
+    Inherits System.Web.UI.Page
+
+    ''' <summary>
+    ''' These names must match the posted field names of the controls, because SaveQuestion reads
+    ''' the raw form values.
+    ''' </summary>
+    Private Const FORM_CONTROL_OPTION_TYPE As String = "optionQuestionType"
+    Private Const FORM_CONTROL_TEXT_QUESTION As String = "txtQuestion"
+
+    Protected WithEvents lblDuplicate As System.Web.UI.WebControls.Label
+    Protected WithEvents btnCancel As System.Web.UI.WebControls.Button
+    Protected WithEvents lblLongQuestion As System.Web.UI.WebControls.Label
+    Protected WithEvents lblSurvey As System.Web.UI.WebControls.Label
+    Protected WithEvents txtQuestion As System.Web.UI.WebControls.TextBox
+    Protected WithEvents optionQuestionType As System.Web.UI.WebControls.RadioButtonList
+    Protected WithEvents lblInstructions As System.Web.UI.WebControls.Label
+    Protected WithEvents lblShortQuestion As System.Web.UI.WebControls.Label
+    Protected WithEvents lblMissingType As System.Web.UI.WebControls.Label
+    Protected WithEvents lblQuestionType As System.Web.UI.WebControls.Label
+    Protected WithEvents btnSave As System.Web.UI.WebControls.Button
+    Protected WithEvents lblQuestion As System.Web.UI.WebControls.Label
+
+
+#Region " Web Form Designer Generated Code "
+
+    'This call is required by the Web Form Designer.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        Me.ID = "EditQuestionPage"
+    End Sub
+    'NOTE: The following procedure is required by the Web Form Designer
+    'DO NOT MODIFY IT USING THE CODE EDITOR.
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+        'CODEGEN: This method call is required by the Web Form Designer
+        'Do not modify it using the code editor.
+        InitializeComponent()
+    End Sub
+
+#End Region
+
+
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Must run before RefuseUnauthorizedRoles, whose User.IsInRole checks use the roles
+        ' restored from session here.
+        InitializeRoleBasedSecurity()
+        RefuseUnauthorizedRoles()
+        InitializeDisplay()
+    End Sub
+
+    Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
+        ' Clearing these keys makes the next visit start a new question instead of showing stale
+        ' values.
+        Session.Remove("QuestionId")
+        Session.Remove("Question")
+        Session.Remove("QuestionType")
+        Response.Redirect("questions.aspx")
+    End Sub
+
+    Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
+        Call SaveQuestion()
+    End Sub
+
+    Private Sub SaveQuestion()
+        Dim iQuestionId As Integer = Session.Item("QuestionId")
+        Dim iType As Integer = 0
+        Dim sQuestion As String
+        ' Raw posted values are read because Page_Load runs before this click handler, and
+        ' InitializeDisplay has already reset txtQuestion to the session value.
+        Dim sOptionQuestionType As String = Request.Form(FORM_CONTROL_OPTION_TYPE)
+
+        sQuestion = Request.Form(FORM_CONTROL_TEXT_QUESTION)
+        iType = GetQuestionType(sOptionQuestionType)
+        ' These are stored before validation so that after a failed check redirects back,
+        ' InitializeDisplay can refill the form with what was typed.
+        Session.Add("QuestionType", iType)
+        Session.Add("Question", sQuestion)
+
+        ' Response.Redirect ends the request, so the first failing check stops here and nothing is
+        ' inserted or updated.
+        Call ValidateMinimumLength(sQuestion, iQuestionId)
+        Call ValidateMaximumLength(sQuestion, iQuestionId)
+        Call ValidateQuestionTypeIsSelected(iType, iQuestionId)
+
+        If iQuestionId = 0 Then
+            iQuestionId = InsertQuestion(sQuestion, iType)
+            ' Storing the new id makes later saves of this question run as updates rather than new
+            ' inserts.
+            Session.Add("QuestionId", iQuestionId)
+        Else
+            Call UpdateQuestion(iQuestionId, sQuestion, iType)
+        End If
+
+        ' Types 2 to 6 continue to the answers page. Type 1 and any other value return to the
+        ' question list.
+        Select Case iType
+            Case 1
+                Response.Redirect("questions.aspx")
+            Case 2, 3, 4, 5, 6
+                Response.Redirect("answers.aspx")
+            Case Else
+                Response.Redirect("questions.aspx")
+        End Select
+    End Sub
+
+    Private Sub UpdateQuestion(ByVal iQuestionId As Integer, ByVal sQuestion As String, ByVal iQuestionType As Integer)
+        Dim iSqlDbCode As Integer
+        Dim oBusinessLogic As New SurveyAdminLogic.BusinessLogic
+
+        oBusinessLogic.UpdateQuestion(Session.Item("Key"), iQuestionId, sQuestion, iQuestionType, iSqlDbCode)
+        oBusinessLogic = Nothing
+
+        Select Case iSqlDbCode
+            Case 0
+
+            Case 1002
+
+            Case 1004
+
+            ' A duplicate question is reported as code 3012, which InitializeDisplay shows through
+            ' lblDuplicate.
+            Case 1006
+                Session.Add("Code", 3012)
+                Response.Redirect(Constants.BuildQueryString("editquestion.aspx", "qid", iQuestionId))
+
+            Case 2001
+
+            Case Else
+
+        End Select
+    End Sub
+
+    Private Function InsertQuestion(ByVal sQuestion As String, ByVal iQuestionType As Integer) As Integer
+        Dim iSqlDbCode As Integer
+        Dim iQuestionId As Integer
+        Dim oBusinessLogic As New SurveyAdminLogic.BusinessLogic
+
+        iQuestionId = oBusinessLogic.InsertQuestion(Session.Item("Key"), Session.Item("SurveyId"), sQuestion, iQuestionType, 0, iSqlDbCode)
+        oBusinessLogic = Nothing
+
+        Select Case iSqlDbCode
+            Case 0
+
+            Case 1001
+
+            Case 1004
+
+            Case 1006
+                Session.Add("Code", 3012)
+                ' A new question has no id yet, so the page reopens without a qid.
+                Response.Redirect("editquestion.aspx")
+
+            Case 2001
+
+            Case Else
+
+        End Select
+
+        Return iQuestionId
+    End Function
+
+    Private Sub InitializeRoleBasedSecurity()
+        Dim oRoleBasedSecurity As New RoleBasedSecurity
+        Dim aRoles As String() = Session.Item("Roles")
+        oRoleBasedSecurity.RestoreRoles(aRoles)
+        oRoleBasedSecurity = Nothing
+    End Sub
+
+    Private Sub RefuseUnauthorizedRoles()
+        'REFUSE IF NOT AN ADMIN, OR AN OWNER OR AN ANALYST.
+        If User.IsInRole("SurveyAdministrator") = False And _
+           User.IsInRole("SurveyOwner") = False And _
+           User.IsInRole("SurveyAnalyst") = False Then
+            ' Response.Redirect ends the request, so InitializeDisplay never runs for a refused
+            ' user.
+            Response.Redirect("surveys.aspx")
+        End If
+    End Sub
+
+    Private Sub InitializeDisplay()
+        Dim iQuestionId As Integer = Session.Item("QuestionId")
+        Dim sQuestion As String = Session.Item("Question")
+        Dim iCode As Integer = Session.Item("Code")
+        Dim iQuestionType As Integer = Session.Item("QuestionType")
+        Dim oAnswersDataSet As Answers
+
+        If iQuestionId = 0 Then
+            lblInstructions.Text = "Create a new question for the survey"
+        Else
+            lblInstructions.Text = "This is a question in the survey"
+        End If
+
+        lblShortQuestion.Visible = False
+        lblLongQuestion.Visible = False
+        lblDuplicate.Visible = False
+        lblMissingType.Visible = False
+
+        lblSurvey.Text = Session.Item("Survey")
+
+        ' A code above zero means a redirect from a failed save. The typed values are shown again,
+        ' and Code is reset to 0 so each message appears only once.
+        If iCode > 0 Then
+            Select Case iCode
+                Case 3006
+                    lblShortQuestion.Visible = True
+                Case 3002
+                    lblLongQuestion.Visible = True
+                Case 3009
+                    lblMissingType.Visible = True
+                Case 3012
+                    lblDuplicate.Visible = True
+            End Select
+            txtQuestion.Text = sQuestion
+            Call PresetQuestionType(iQuestionType)
+            Session.Add("Code", 0)
+            Exit Sub
+        End If
+
+        'IF FIRST TIME VISITING THIS PAGE FOR A NEW QUESTION
+        If Request.QueryString.Count = 0 Then
+            sQuestion = ""
+            iQuestionType = 0
+            Session.Add("Question", sQuestion)
+            Session.Add("QuestionId", 0)
+            Call PresetQuestionType(iQuestionType)
+            txtQuestion.Text = sQuestion
+            Exit Sub
+        End If
+
+        iQuestionId = Request.QueryString("qid")
+        ' The question text and type come back through the ByRef arguments.
+        oAnswersDataSet = GetAnswersDataSet(iQuestionId, sQuestion, iQuestionType)
+        Session.Add("Question", sQuestion)
+        Session.Add("QuestionId", iQuestionId)
+        Call PresetQuestionType(iQuestionType)
+        txtQuestion.Text = sQuestion
+    End Sub
+
+    Private Function GetAnswersDataSet(ByVal iQuestionId As Integer, ByRef sQuestion As String, ByRef iType As Integer) As Answers
+        Dim oAnswers As New Answers
+        Dim sXml As String
+        Dim iSqlDbCode As Integer
+        Dim iSurveyId As Integer
+        Dim oBusinessLogic As New SurveyAdminLogic.BusinessLogic
+        Dim oDoc As New System.Xml.XmlDocument
+        Dim oReader As StringReader
+        Dim oAttribute As Xml.XmlAttribute
+
+        ' With no resolver, no external DTDs or entities are fetched while the answers XML is
+        ' loaded.
+        oDoc.XmlResolver = Nothing
+        sQuestion = String.Empty
+        sXml = oBusinessLogic.GetAnswers(iQuestionId, sQuestion, iType, iSurveyId, iSqlDbCode)
+        oBusinessLogic = Nothing
+
+        If sXml <> String.Empty Then
+            Select Case iSqlDbCode
+                Case 0
+                    Try
+                        oDoc.LoadXml(sXml)
+                        oReader = New StringReader(sXml)
+                        oDoc.Load(oReader)
+
+                        'CREATE AND APPEND THE NEW ATTRIBUTE "XML:NAMESPACE" 
+                        oAttribute = oDoc.CreateAttribute("xmlns")
+                        oDoc.FirstChild.Attributes.Append(oAttribute)
+                        oDoc.FirstChild.Attributes("xmlns").Value = "http://tempuri.org/GetAnswer.xsd"
+                        oAnswers.ReadXml(New System.IO.StringReader(oDoc.InnerXml), XmlReadMode.ReadSchema)
+                    Catch ex As Exception
+
+                    End Try
+                    Return oAnswers
+
+                Case Else
+            End Select
+
+        End If
+        ' Nothing is returned when there is no XML or the code is nonzero. A parse failure instead
+        ' returns the empty Answers.
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' These strings must match the item values of optionQuestionType. An unknown or missing value
+    ''' gives 0, which ValidateQuestionTypeIsSelected rejects.
+    ''' </summary>
+    Private Function GetQuestionType(ByVal sQuestionType As String) As Integer
+        Select Case sQuestionType
+            Case "Edit"
+                Return 1
+            Case "RadioButton"
+                Return 2
+            Case "DropDown"
+                Return 3
+            Case "SSListBox"
+                Return 4
+            Case "MSListBox"
+                Return 5
+            Case "CheckBox"
+                Return 6
+            Case Else
+                Return 0
+        End Select
+    End Function
+
+    Private Sub ValidateMinimumLength(ByVal sQuestion As String, ByVal iQuestionId As Integer)
+        If sQuestion.Length < 1 Then
+            Session.Add("Code", 3006)
+
+            If iQuestionId = 0 Then
+                Response.Redirect("editquestion.aspx")
+            Else
+                Response.Redirect(Constants.BuildQueryString("editquestion.aspx", "qid", iQuestionId))
+            End If
+        End If
+    End Sub
+
+    Private Sub ValidateMaximumLength(ByVal sQuestion As String, ByVal iQuestionId As Integer)
+        ' The limit is 100 characters: 100 is accepted, 101 is rejected with code 3002.
+        If sQuestion.Length > 100 Then
+            Session.Add("Code", 3002)
+            If iQuestionId = 0 Then
+                Response.Redirect("editquestion.aspx")
+            Else
+                ' An existing question keeps its qid in the URL so the page stays tied to it.
+                Response.Redirect(Constants.BuildQueryString("editquestion.aspx", "qid", iQuestionId))
+            End If
+        End If
+    End Sub
+
+    Private Sub ValidateQuestionTypeIsSelected(ByVal iQuestionType As Integer, ByVal iQuestionId As Integer)
+        If iQuestionType = 0 Then
+            Session.Add("Code", 3009)
+            If iQuestionId = 0 Then
+                Response.Redirect("editquestion.aspx")
+            Else
+                Response.Redirect(Constants.BuildQueryString("editquestion.aspx", "qid", iQuestionId))
+            End If
+        End If
+    End Sub
+
+    Private Sub PresetQuestionType(ByVal iType As Integer)
+        Select Case iType
+            Case 1, 2, 3, 4, 5, 6
+                ' Type n sits at item index n - 1 (type 3, DropDown, is Items(2)). The list order
+                ' must therefore follow GetQuestionType. Type 0 or any unknown type leaves nothing
+                ' selected.
+                optionQuestionType.Items(iType - 1).Selected = True
+            Case Else
+
+        End Select
+    End Sub
+End Class
