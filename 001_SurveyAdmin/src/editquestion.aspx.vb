@@ -252,7 +252,7 @@ Public Class [EditQuestionPage]
         Dim oBusinessLogic As New SurveyAdminLogic.BusinessLogic
         Dim oDoc As New System.Xml.XmlDocument
         Dim oReader As StringReader
-        Dim oAttribute As Xml.XmlAttribute
+        Dim oAttribute As System.Xml.XmlAttribute
 
         ' With no resolver, no external DTDs or entities are fetched while the answers XML is
         ' loaded.
