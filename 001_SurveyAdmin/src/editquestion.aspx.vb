@@ -236,6 +236,7 @@ Public Class [EditQuestionPage]
         End If
 
         iQuestionId = Request.QueryString("qid")
+        lblInstructions.Text = "This is a question in the survey"
         ' The question text and type come back through the ByRef arguments.
         oAnswersDataSet = GetAnswersDataSet(iQuestionId, sQuestion, iQuestionType)
         Session.Add("Question", sQuestion)

@@ -136,7 +136,7 @@ Public Class QuestionsPage
                     ' in the DataSet object
                     oAttribute = oDocument.CreateAttribute("xmlns")
                     oDocument.FirstChild.Attributes.Append(oAttribute)
-                    oDocument.FirstChild.Attributes.Item("xmlns").Value = "http://tempuri.org/GetQuestion.xsd"
+                    oDocument.FirstChild.Attributes("xmlns").Value = "http://tempuri.org/GetQuestion.xsd"
                     oRecords.ReadXml(New StringReader(oDocument.InnerXml), XmlReadMode.ReadSchema)
                     GetQuestionsDataSet = oRecords
                 Case 1001
