@@ -75,8 +75,8 @@ Public Class Browser
     End Function
 
     ''' <summary>
-    ''' Clicks a submit button: posts the form's hidden fields, text boxes and checked radio
-    ''' buttons with asFields (name, value pairs; a value of Nothing leaves the field out).
+    ''' Clicks a submit button: posts the form's hidden fields, text boxes, text areas and checked
+    ''' radio buttons with asFields (name, value pairs; a value of Nothing leaves the field out).
     ''' </summary>
     Public Function Post(ByVal sButton As String, ByVal ParamArray asFields() As String) As Browser
         Dim oForm As New Dictionary(Of String, String)
@@ -84,6 +84,9 @@ Public Class Browser
             Dim sName = Attribute(oInput.Value, "name"), sType = Attribute(oInput.Value, "type")
             If sName Is Nothing OrElse sType = "submit" OrElse (sType = "radio" AndAlso Not oInput.Value.Contains("checked")) Then Continue For
             oForm(sName) = If(Attribute(oInput.Value, "value"), "")
+        Next
+        For Each oArea As Match In Regex.Matches(Html, "(<textarea[^>]*>)(.*?)</textarea>", RegexOptions.Singleline)
+            oForm(Attribute(oArea.Groups(1).Value, "name")) = WebUtility.HtmlDecode(oArea.Groups(2).Value)
         Next
         Dim sTag = Regex.Match(Html, "<input[^>]*name=""" & sButton & """[^>]*>").Value
         Assert.True(sTag <> "", "no button " & sButton & " on " & Page)

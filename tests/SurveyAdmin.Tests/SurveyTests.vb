@@ -80,6 +80,7 @@ Public Class SurveyTests
         Assert.Contains(sTitle, b.Text)
         Assert.Contains("Answer=""" & sRed & """ Count=""2""", b.Text)
         Assert.Contains("Answer=""" & sBlue & """ Count=""1""", b.Text)
+        Assert.Equal("surveys.aspx", b.Post("btnSurvey").Page)
         AddUser(sAnalyst, "SurveyAnalyst")
         Assert.Equal("surveys.aspx", Browser.SignIn(sAnalyst).Open(sResults).Page)
     End Sub
