@@ -1,4 +1,4 @@
-<%@ Page Inherits="SurveyAdmin.ResultsPage" AutoEventWireup="false" %>
+<%@ Page Inherits="SurveyAdmin.ResultsPage" AutoEventWireup="false" ValidateRequest="false" %>
 <html>
 <head><title>Results</title></head>
 <body>
