@@ -193,7 +193,7 @@ Public Class AnalystsPage
             
         Else
 
-            tc1.Text = sAlias
+            tc1.Text = Server.HtmlEncode(sAlias)
 
             hl = New HyperLink()
             Select Case iPermission

@@ -47,10 +47,11 @@ Public Class SurveyTests
 
     <Fact>
     Public Sub GrantedAnalystSeesTheSurveyUntilRevoked()
-        Dim sAnalyst = Unique("analyst"), sTitle = Unique("Granted")
+        Dim sAnalyst = Unique("R&D"), sTitle = Unique("Granted")
         AddUser(sAnalyst, "SurveyAnalyst")
         Dim b = AddSurvey(Browser.SignIn("administrator"), sTitle).Post("btnAnalysts")
         Assert.Contains(sAnalyst, b.Table("DeniedTable"))
+        Assert.Contains(">" & WebUtility.HtmlEncode(sAnalyst) & "<", b.Html)
         Assert.Contains(sAnalyst, b.Click("Grant", sAnalyst).Table("AnalystsTable"))
         Assert.Contains(sTitle, Browser.SignIn(sAnalyst).Text)
         Assert.Contains(sAnalyst, b.Click("Revoke", sAnalyst).Table("DeniedTable"))
