@@ -64,6 +64,7 @@ Public Class ResultsPage
             sResults = objBusinessLogic.GetResults(sKey, sSurveyId, sName, iError)
         Catch x As Exception
             ' proceed and test iError
+            iError = ERROR_CONNECTION_TROUBLE
         End Try
         objBusinessLogic = Nothing
 

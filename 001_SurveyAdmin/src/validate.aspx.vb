@@ -32,7 +32,7 @@ Public Class ValidatePage
             sKey = oBusiness.GetKey(System.Web.HttpContext.Current.User.Identity.Name, iResultCode)
 
         Catch ex As Exception
-
+            iResultCode = ERROR_CONNECTION_TROUBLE
         End Try
 
         Select Case iResultCode
