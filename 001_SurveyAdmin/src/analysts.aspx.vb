@@ -106,7 +106,7 @@ Public Class AnalystsPage
         iUserId = CInt(sUserId)
         sQuestionId = CStr(Session("SurveyId"))
 
-        If Request.QueryString.Count > 0 Then
+        If Request.QueryString.Count > 0 AndAlso Request.QueryString(QUERY_TOKEN) = ActionToken() Then
             Select Case sAction
                 Case "revoke"
                     Dim oBusinessLogic As SurveyAdminLogic.BusinessLogic

@@ -110,7 +110,7 @@ Public Class AnswersPage
         sAnswerId = Request.QueryString.Item("aid")
         sIndex = Request.QueryString.Item("index")
 
-        If Request.QueryString.Count > 0 Then
+        If Request.QueryString.Count > 0 AndAlso Request.QueryString(QUERY_TOKEN) = ActionToken() Then
             Select Case sAction
                 Case "delete"
                     Dim oBusinessLogic As SurveyAdminLogic.BusinessLogic

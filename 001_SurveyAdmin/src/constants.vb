@@ -80,6 +80,7 @@ Friend Module Constants
     Public Const SESSION_ROLES As String = "Roles"
     Public Const SESSION_SURVEY As String = "Survey"
     Public Const SESSION_SURVEY_ID As String = "SurveyId"
+    Public Const SESSION_TOKEN As String = "Token"
     Public Const SESSION_USER As String = "User"
     Public Const SESSION_USER_ROLE As String = "UserRole"
 
@@ -126,6 +127,7 @@ Friend Module Constants
     Public Const QUERY_QUESTION_ID As String = "qid"
     Public Const QUERY_ANSWER_ID As String = "aid"
     Public Const QUERY_USER_ID As String = "uid"
+    Public Const QUERY_TOKEN As String = "token"
 
     '
     ' Overloaded Query Builder
@@ -137,13 +139,26 @@ Friend Module Constants
     End Function
 
     Public Function BuildQueryString(ByVal sPage As String, ByVal sIdAttribute As String, ByVal sIdValue As String, ByVal sAction As String) As String
-        ' The action always comes first, e.g. "answers.aspx?action=delete&aid=7".
-        BuildQueryString = sPage & "?" & QUERY_ACTION & "=" & sAction & "&" & sIdAttribute & "=" & sIdValue
+        ' The action always comes first and the session's token last, e.g.
+        ' "answers.aspx?action=delete&aid=7&token=...".
+        BuildQueryString = sPage & "?" & QUERY_ACTION & "=" & sAction & "&" & sIdAttribute & "=" & sIdValue _
+                            & "&" & QUERY_TOKEN & "=" & ActionToken()
     End Function
 
     Public Function BuildQueryString(ByVal sPage As String, ByVal sIdAttribute As String, ByVal sIdValue As String, ByVal sAction As String, ByVal sIndexId As String) As String
         BuildQueryString = sPage & "?" & QUERY_ACTION & "=" & sAction & "&" & sIdAttribute & "=" & sIdValue _
-                            & "&" & QUERY_INDEX & "=" & sIndexId
+                            & "&" & QUERY_INDEX & "=" & sIndexId & "&" & QUERY_TOKEN & "=" & ActionToken()
+    End Function
+
+    ''' <summary>
+    ''' The session's random token, made on first use. Every action link carries it, and a page
+    ''' acts on its query string only when it holds this token, so a link from another site does
+    ''' nothing.
+    ''' </summary>
+    Public Function ActionToken() As String
+        Dim oSession As System.Web.SessionState.HttpSessionState = System.Web.HttpContext.Current.Session
+        If oSession(SESSION_TOKEN) Is Nothing Then oSession(SESSION_TOKEN) = Guid.NewGuid().ToString("N")
+        ActionToken = CStr(oSession(SESSION_TOKEN))
     End Function
 
 

@@ -214,7 +214,7 @@ Public Class QuestionsPage
         sQId = Request.QueryString("qid")
         sIndex = Request.QueryString("index")
 
-        If Request.QueryString.Count > 0 Then
+        If Request.QueryString.Count > 0 AndAlso Request.QueryString(QUERY_TOKEN) = ActionToken() Then
             Select Case sURLAction
                 Case "delete"
                     oService = New BusinessLogic

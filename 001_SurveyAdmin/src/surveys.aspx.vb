@@ -68,7 +68,7 @@ Public Class SurveysPage
 
         ' Only action "delete" does anything. Any other query string falls through to the normal
         ' listing.
-        If Request.QueryString().Count > 0 Then
+        If Request.QueryString().Count > 0 AndAlso Request.QueryString(QUERY_TOKEN) = ActionToken() Then
             ' respond to the user's action
             Select Case sAction
                 Case "delete"

@@ -187,7 +187,7 @@ Public Class UsersPage
 
         Dim iResultCode As Integer
 
-        If Request.QueryString.Count > 0 Then
+        If Request.QueryString.Count > 0 AndAlso Request.QueryString(QUERY_TOKEN) = ActionToken() Then
             Select Case sAction
                 Case "delete"
                     Dim oBusiness As New SurveyAdminLogic.BusinessLogic

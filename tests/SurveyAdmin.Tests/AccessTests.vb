@@ -18,11 +18,13 @@ Public Class AccessTests
         Dim sAnswerEdit = b.Link("Edit", sAnswer), sAnswerDelete = b.Link("Delete", sAnswer)
         Dim sQuestionEdit = b.Open("questions.aspx").Link("Edit", sQuestion), sQuestionDelete = b.Link("Delete", sQuestion)
         Dim sSurveyDelete = b.Open("surveys.aspx").Link("Delete", sTitle)
-        Dim o = Browser.SignIn(sOther)
+        Dim sTheirs = Unique("Theirs"), o = AddSurvey(Browser.SignIn(sOther), sTheirs)
         o.Open(sAnswerEdit).Post("btnSave", "txtAnswer", "Changed")
         o.Open(sQuestionEdit).Post("btnSave", "txtQuestion", "Changed", "optionQuestionType", "Edit")
+        ' With the token of his own links, so that the access rules refuse him and not the token.
+        Dim sToken = Regex.Match(o.Open("surveys.aspx").Link("Delete", sTheirs), "token=\w+").Value
         For Each sDelete In {sAnswerDelete, sQuestionDelete, sSurveyDelete}
-            o.Open(sDelete)
+            o.Open(Regex.Replace(sDelete, "token=\w+", sToken))
         Next
         Assert.Contains(sTitle, b.Open("surveys.aspx").Text)
         Assert.Equal("1. " & sQuestion & " Edit | Delete", b.Click("Edit", sTitle).Row(sQuestion))
