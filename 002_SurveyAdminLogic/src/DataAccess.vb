@@ -57,9 +57,8 @@ Public Class DataAccess
     End Sub
 
     ''' <summary>
-    ''' The argument is stored before InitializeComponent, but InitializeComponent then sets
-    ''' dbConnection from the app setting, so the connection only uses this value once
-    ''' ConnectionString is assigned.
+    ''' The argument is stored before InitializeComponent, which then sets dbConnection from it
+    ''' instead of the app setting.
     ''' </summary>
     Public Sub New(ByVal connect As String)
         MyBase.New()
@@ -124,7 +123,11 @@ Public Class DataAccess
         '
         'dbConnection
         '
-        Me.dbConnection.ConnectionString = CType(appReader.GetValue("dbConnection.ConnectionString", GetType(System.String)), String)
+        If msConnectionString = String.Empty Then
+            Me.dbConnection.ConnectionString = CType(appReader.GetValue("dbConnection.ConnectionString", GetType(System.String)), String)
+        Else
+            Me.dbConnection.ConnectionString = msConnectionString
+        End If
         '
         'cmdDeleteAnswer
         '
