@@ -94,7 +94,7 @@ Public Class AnalystsPage
 
     Private Sub RespondToUserAction()
         Dim sKey As String
-        Dim sQuestionId As String
+        Dim sSurveyId As String
         Dim sAction As String
         Dim iUserId As Integer
         Dim sUserId As String
@@ -104,7 +104,7 @@ Public Class AnalystsPage
         sAction = Request.QueryString.Item("action")
         sUserId = Request.QueryString.Item("uid")
         iUserId = CInt(sUserId)
-        sQuestionId = CStr(Session("SurveyId"))
+        sSurveyId = CStr(Session("SurveyId"))
 
         If Request.QueryString.Count > 0 AndAlso Request.QueryString(QUERY_TOKEN) = ActionToken() Then
             Select Case sAction
@@ -113,7 +113,7 @@ Public Class AnalystsPage
 
                     oBusinessLogic = New SurveyAdminLogic.BusinessLogic()
                     Try
-                        oBusinessLogic.RevokeAnalyst(sKey, sQuestionId, iUserId, iReturn)
+                        oBusinessLogic.RevokeAnalyst(sKey, sSurveyId, iUserId, iReturn)
                     Catch ex As Exception
                     End Try
                     oBusinessLogic = Nothing
@@ -137,7 +137,7 @@ Public Class AnalystsPage
 
                     oBusinessLogic = New SurveyAdminLogic.BusinessLogic()
                     Try
-                        oBusinessLogic.GrantAnalyst(sKey, sQuestionId, iUserId, iReturn)
+                        oBusinessLogic.GrantAnalyst(sKey, sSurveyId, iUserId, iReturn)
                     Catch ex As Exception
                     End Try
                     oBusinessLogic = Nothing

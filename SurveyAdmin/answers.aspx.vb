@@ -156,7 +156,7 @@ Public Class AnswersPage
         End If
     End Sub
 
-    Private Sub AppendAnswersTableRow(ByVal bHeader As Boolean, ByVal sId As String, ByVal iIndex As Integer, ByVal sQuestion As String, ByVal iCount As Integer)
+    Private Sub AppendAnswersTableRow(ByVal bHeader As Boolean, ByVal sId As String, ByVal iIndex As Integer, ByVal sAnswer As String, ByVal iCount As Integer)
         Dim tr As TableRow
         Dim tc1 As TableCell
         Dim tc2 As TableCell
@@ -208,7 +208,7 @@ Public Class AnswersPage
             tc1.HorizontalAlign = HorizontalAlign.Right
             tc1.VerticalAlign = VerticalAlign.Top
 
-            tc2.Text = sQuestion
+            tc2.Text = sAnswer
             tc2.VerticalAlign = VerticalAlign.Top
 
             hl1 = New HyperLink()

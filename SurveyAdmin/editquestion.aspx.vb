@@ -249,7 +249,7 @@ Public Class [EditQuestionPage]
         Dim oAnswers As New Answers
         Dim sXml As String
         Dim iSqlDbCode As Integer
-        Dim iSurveyId As Integer
+        Dim iCount As Integer
         Dim oBusinessLogic As New SurveyAdminLogic.BusinessLogic
         Dim oDoc As New System.Xml.XmlDocument
         Dim oReader As StringReader
@@ -259,7 +259,7 @@ Public Class [EditQuestionPage]
         ' loaded.
         oDoc.XmlResolver = Nothing
         sQuestion = String.Empty
-        sXml = oBusinessLogic.GetAnswers(iQuestionId, sQuestion, iType, iSurveyId, iSqlDbCode)
+        sXml = oBusinessLogic.GetAnswers(iQuestionId, sQuestion, iType, iCount, iSqlDbCode)
         oBusinessLogic = Nothing
 
         If sXml <> String.Empty Then
