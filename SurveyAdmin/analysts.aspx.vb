@@ -63,14 +63,14 @@ Public Class AnalystsPage
         iDenied = 0
         iGranted = 0
         objAnalysts = Me.GetAnalystsDataSet(CStr(Session("SurveyId")))
-        Me.AppendAnalystsTableRow(True, 0, String.Empty, 0)
-        Me.AppendAnalystsTableRow(True, 1, String.Empty, 0)
+        Me.AppendAnalystsTableRow(True, Constants.PermissionType.Denied, String.Empty, 0)
+        Me.AppendAnalystsTableRow(True, Constants.PermissionType.Granted, String.Empty, 0)
         If Not (objAnalysts Is Nothing) Then
             For Each objAnalystRow In objAnalysts.Analyst.Rows
                 Select Case CInt(objAnalystRow.Permission)
-                    Case 0
+                    Case Constants.PermissionType.Denied
                         iDenied += 1
-                    Case 1
+                    Case Constants.PermissionType.Granted
                         iGranted += 1
                 End Select
                 Me.AppendAnalystsTableRow(False, CInt(objAnalystRow.Permission), objAnalystRow._Alias, CInt(objAnalystRow.Id))
@@ -119,15 +119,15 @@ Public Class AnalystsPage
                     oBusinessLogic = Nothing
 
                     Select Case iReturn
-                        Case 0
+                        Case Constants.RETURN_SUCCESS
                             Response.Redirect("analysts.aspx")
-                        Case 1001
+                        Case Constants.RETURN_INVALID_SURVEY_NUMBER
                             Response.Redirect("analysts.aspx")
-                        Case 1003
+                        Case Constants.RETURN_INVALID_USER_ID
                             Response.Redirect("analysts.aspx")
-                        Case 1004
+                        Case Constants.RETURN_ACCESS_DENIED
                             Response.Redirect("analysts.aspx")
-                        Case 2001
+                        Case Constants.ERROR_CONNECTION_TROUBLE
                             Response.Redirect("analysts.aspx")
                         Case Else
                             Response.Redirect("analysts.aspx")
@@ -143,15 +143,15 @@ Public Class AnalystsPage
                     oBusinessLogic = Nothing
 
                     Select Case iReturn
-                        Case 0
+                        Case Constants.RETURN_SUCCESS
                             Response.Redirect("analysts.aspx")
-                        Case 1001
+                        Case Constants.RETURN_INVALID_SURVEY_NUMBER
                             Response.Redirect("analysts.aspx")
-                        Case 1003
+                        Case Constants.RETURN_INVALID_USER_ID
                             Response.Redirect("analysts.aspx")
-                        Case 1004
+                        Case Constants.RETURN_ACCESS_DENIED
                             Response.Redirect("analysts.aspx")
-                        Case 2001
+                        Case Constants.ERROR_CONNECTION_TROUBLE
                             Response.Redirect("analysts.aspx")
                         Case Else
                             Response.Redirect("analysts.aspx")
@@ -180,11 +180,11 @@ Public Class AnalystsPage
 
         tc1.Font.Bold = bHeader
         tc1.BackColor = color
-        tc1.Width = Unit.Percentage(70)
+        tc1.Width = Unit.Percentage(Constants.GRID_ANALYSTS_ALIAS_WIDTH)
 
         tc2.Font.Bold = bHeader
         tc2.BackColor = color
-        tc2.Width = Unit.Percentage(30)
+        tc2.Width = Unit.Percentage(Constants.GRID_ANALYSTS_ACTION_WIDTH)
 
         If bHeader Then
 
@@ -197,10 +197,10 @@ Public Class AnalystsPage
 
             hl = New HyperLink()
             Select Case iPermission
-                Case 0
+                Case Constants.PermissionType.Denied
                     hl.Text = "Grant"
                     hl.NavigateUrl = Constants.BuildQueryString("analysts.aspx", "uid", CStr(iUserId), "grant")
-                Case 1
+                Case Constants.PermissionType.Granted
                     hl.Text = "Revoke"
                     hl.NavigateUrl = Constants.BuildQueryString("analysts.aspx", "uid", CStr(iUserId), "revoke")
             End Select
@@ -208,14 +208,14 @@ Public Class AnalystsPage
 
         End If
 
-        tr.Width = Unit.Pixel(600)
+        tr.Width = Unit.Pixel(Constants.GRID_WIDTH_PIXELS)
         tr.Cells.Add(tc1)
         tr.Cells.Add(tc2)
 
         Select Case iPermission
-            Case 0
+            Case Constants.PermissionType.Denied
                 Me.DeniedTable.Rows.Add(tr)
-            Case 1
+            Case Constants.PermissionType.Granted
                 Me.AnalystsTable.Rows.Add(tr)
         End Select
     End Sub
@@ -243,9 +243,9 @@ Public Class AnalystsPage
 
         If Not sXml = String.Empty Then
             Select Case iReturn
-                Case 1001
-                Case 1004
-                Case 0
+                Case Constants.RETURN_INVALID_SURVEY_NUMBER
+                Case Constants.RETURN_ACCESS_DENIED
+                Case Constants.RETURN_SUCCESS
                     Try
                         xmlDocument.LoadXml(sXml)
                         stringReader = New System.IO.StringReader(sXml)
@@ -257,7 +257,7 @@ Public Class AnalystsPage
                     Catch ex As Exception
                     End Try
                     Return objAnalysts
-                Case 2001
+                Case Constants.ERROR_CONNECTION_TROUBLE
             End Select
         End If
     End Function

@@ -123,11 +123,11 @@ Public Class AnswersPage
                     oBusinessLogic = Nothing
 
                     Select Case iReturn
-                        Case 0
+                        Case Constants.RETURN_SUCCESS
                             Response.Redirect("answers.aspx")
-                        Case 1004
+                        Case Constants.RETURN_ACCESS_DENIED
                             Response.Redirect("answers.aspx")
-                        Case 2001
+                        Case Constants.ERROR_CONNECTION_TROUBLE
                             Response.Redirect("answers.aspx")
                         Case Else
                             Response.Redirect("answers.aspx")
@@ -143,11 +143,11 @@ Public Class AnswersPage
                     oBusinessLogic = Nothing
 
                     Select Case iReturn
-                        Case 0
+                        Case Constants.RETURN_SUCCESS
                             Response.Redirect("answers.aspx")
-                        Case 1004
+                        Case Constants.RETURN_ACCESS_DENIED
                             Response.Redirect("answers.aspx")
-                        Case 2001
+                        Case Constants.ERROR_CONNECTION_TROUBLE
                             Response.Redirect("answers.aspx")
                         Case Else
                             Response.Redirect("answers.aspx")
@@ -186,15 +186,15 @@ Public Class AnswersPage
 
         tc1.Font.Bold = bHeader
         tc1.BackColor = color
-        tc1.Width = Unit.Percentage(2)
+        tc1.Width = Unit.Percentage(Constants.GRID_ANSWERS_INDEX_WIDTH)
 
         tc2.Font.Bold = bHeader
         tc2.BackColor = color
-        tc2.Width = Unit.Percentage(60)
+        tc2.Width = Unit.Percentage(Constants.GRID_ANSWERS_ANSWER_WIDTH)
 
         tc3.Font.Bold = bHeader
         tc3.BackColor = color
-        tc3.Width = Unit.Percentage(30)
+        tc3.Width = Unit.Percentage(Constants.GRID_ANSWERS_ACTION_WIDTH)
 
         If bHeader Then
 
@@ -225,7 +225,7 @@ Public Class AnswersPage
             tc3.Controls.Add(hl2)
 
             hl3 = New HyperLink()
-            If (iIndex = 1) Then
+            If (iIndex = Constants.GRID_INDEX_TOP_ROW) Then
                 hl3.Text = "Move Last"
                 hl3.NavigateUrl = Constants.BuildQueryString("answers.aspx", "aid", sId, "move", CStr(iCount))
             Else
@@ -270,8 +270,8 @@ Public Class AnswersPage
 
         If Not sXml = String.Empty Then
             Select Case iReturn
-                Case 1002
-                Case 0
+                Case Constants.RETURN_INVALID_QUESTION_ID
+                Case Constants.RETURN_SUCCESS
                     Try
                         xmlDocument.LoadXml(sXml)
                         stringReader = New System.IO.StringReader(sXml)
@@ -283,7 +283,7 @@ Public Class AnswersPage
                     Catch ex As Exception
                     End Try
                     Return objAnswers
-                Case 2001
+                Case Constants.ERROR_CONNECTION_TROUBLE
             End Select
         End If
     End Function

@@ -89,7 +89,7 @@ Public Class EditAnswerPage
         Dim thisException As Exception
 
         Try
-            objEncapsulatedInterface.InsertAnswer(CType(Session(Constants.SESSION_KEY), String), CType(Session(Constants.SESSION_QUESTION_ID), Integer), sAnswer, 0, iRetval)
+            objEncapsulatedInterface.InsertAnswer(CType(Session(Constants.SESSION_KEY), String), CType(Session(Constants.SESSION_QUESTION_ID), Integer), sAnswer, Constants.DEFAULT_ANSWER_SEQUENCE, iRetval)
             objEncapsulatedInterface = Nothing
         Catch thisException
         Finally
@@ -239,7 +239,7 @@ Public Class EditAnswerPage
     Private Sub ValidateMinimumLength(ByVal sAnswer As String, ByVal iAnswerId As Integer)
         If sAnswer.Length() < Constants.VALIDATE_MINIMUM_LENGTH_ANSWER Then
             Session.Add(Constants.SESSION_CODE, Constants.ERROR_MISSING_TEXT_ANSWER)
-            If iAnswerId = 0 Then
+            If iAnswerId = Constants.DEFAULT_ANSWER_ID Then
                 Response.Redirect(Constants.PAGE_EDIT_ANSWER)
             Else
                 Response.Redirect(Constants.BuildQueryString(Constants.PAGE_EDIT_ANSWER, Constants.QUERY_ANSWER_ID, iAnswerId))
@@ -254,7 +254,7 @@ Public Class EditAnswerPage
         If sAnswer.Length() > Constants.VALIDATE_MAXIMUM_LENGTH_ANSWER Then
             Session.Add(Constants.SESSION_CODE, Constants.ERROR_INVALID_LENGTH_ANSWER)
 
-            If iAnswerId = 0 Then
+            If iAnswerId = Constants.DEFAULT_ANSWER_ID Then
                 Response.Redirect(Constants.PAGE_EDIT_ANSWER)
             Else
                 Response.Redirect(Constants.BuildQueryString(Constants.PAGE_EDIT_ANSWER, Constants.QUERY_ANSWER_ID, iAnswerId))

@@ -71,7 +71,7 @@ Public Class [EditQuestionPage]
 
     Private Sub SaveQuestion()
         Dim iQuestionId As Integer = Session.Item("QuestionId")
-        Dim iType As Integer = 0
+        Dim iType As Integer = Constants.DEFAULT_QUESTION_TYPE
         Dim sQuestion As String
         ' Raw posted values are read because Page_Load runs before this click handler, and
         ' InitializeDisplay has already reset txtQuestion to the session value.
@@ -90,7 +90,7 @@ Public Class [EditQuestionPage]
         Call ValidateMaximumLength(sQuestion, iQuestionId)
         Call ValidateQuestionTypeIsSelected(iType, iQuestionId)
 
-        If iQuestionId = 0 Then
+        If iQuestionId = Constants.DEFAULT_QUESTION_ID Then
             iQuestionId = InsertQuestion(sQuestion, iType)
             ' Storing the new id makes later saves of this question run as updates rather than new
             ' inserts.
@@ -102,9 +102,9 @@ Public Class [EditQuestionPage]
         ' Types 2 to 6 continue to the answers page. Type 1 and any other value return to the
         ' question list.
         Select Case iType
-            Case 1
+            Case Constants.QuestionType.Edit
                 Response.Redirect("questions.aspx")
-            Case 2, 3, 4, 5, 6
+            Case Constants.QuestionType.RadioButton, Constants.QuestionType.DropDown, Constants.QuestionType.SSListBox, Constants.QuestionType.MSListBox, Constants.QuestionType.CheckBox
                 Response.Redirect("answers.aspx")
             Case Else
                 Response.Redirect("questions.aspx")
@@ -119,19 +119,19 @@ Public Class [EditQuestionPage]
         oBusinessLogic = Nothing
 
         Select Case iSqlDbCode
-            Case 0
+            Case Constants.RETURN_SUCCESS
 
-            Case 1002
+            Case Constants.RETURN_INVALID_QUESTION_ID
 
-            Case 1004
+            Case Constants.RETURN_ACCESS_DENIED
 
             ' A duplicate question is reported as code 3012, which InitializeDisplay shows through
             ' lblDuplicate.
-            Case 1006
-                Session.Add("Code", 3012)
+            Case Constants.RETURN_DUPLICATE_QUESTION
+                Session.Add("Code", Constants.ERROR_DUPLICATE_QUESTION)
                 Response.Redirect(Constants.BuildQueryString("editquestion.aspx", "qid", iQuestionId))
 
-            Case 2001
+            Case Constants.ERROR_CONNECTION_TROUBLE
 
             Case Else
 
@@ -143,22 +143,22 @@ Public Class [EditQuestionPage]
         Dim iQuestionId As Integer
         Dim oBusinessLogic As New SurveyAdminLogic.BusinessLogic
 
-        iQuestionId = oBusinessLogic.InsertQuestion(Session.Item("Key"), Session.Item("SurveyId"), sQuestion, iQuestionType, 0, iSqlDbCode)
+        iQuestionId = oBusinessLogic.InsertQuestion(Session.Item("Key"), Session.Item("SurveyId"), sQuestion, iQuestionType, Constants.DEFAULT_QUESTION_SEQUENCE, iSqlDbCode)
         oBusinessLogic = Nothing
 
         Select Case iSqlDbCode
-            Case 0
+            Case Constants.RETURN_SUCCESS
 
-            Case 1001
+            Case Constants.RETURN_INVALID_SURVEY_NUMBER
 
-            Case 1004
+            Case Constants.RETURN_ACCESS_DENIED
 
-            Case 1006
-                Session.Add("Code", 3012)
+            Case Constants.RETURN_DUPLICATE_QUESTION
+                Session.Add("Code", Constants.ERROR_DUPLICATE_QUESTION)
                 ' A new question has no id yet, so the page reopens without a qid.
                 Response.Redirect("editquestion.aspx")
 
-            Case 2001
+            Case Constants.ERROR_CONNECTION_TROUBLE
 
             Case Else
 
@@ -192,7 +192,7 @@ Public Class [EditQuestionPage]
         Dim iQuestionType As Integer = Session.Item("QuestionType")
         Dim oAnswersDataSet As Answers
 
-        If iQuestionId = 0 Then
+        If iQuestionId = Constants.DEFAULT_QUESTION_ID Then
             lblInstructions.Text = "Create a new question for the survey"
         Else
             lblInstructions.Text = "This is a question in the survey"
@@ -209,27 +209,27 @@ Public Class [EditQuestionPage]
         ' and Code is reset to 0 so each message appears only once.
         If iCode > 0 Then
             Select Case iCode
-                Case 3006
+                Case Constants.ERROR_MISSING_TEXT_QUESTION
                     lblShortQuestion.Visible = True
-                Case 3002
+                Case Constants.ERROR_INVALID_LENGTH_QUESTION
                     lblLongQuestion.Visible = True
-                Case 3009
+                Case Constants.ERROR_MISSING_TYPE_QUESTION
                     lblMissingType.Visible = True
-                Case 3012
+                Case Constants.ERROR_DUPLICATE_QUESTION
                     lblDuplicate.Visible = True
             End Select
             txtQuestion.Text = sQuestion
             Call PresetQuestionType(iQuestionType)
-            Session.Add("Code", 0)
+            Session.Add("Code", Constants.ERROR_NO_ERROR)
             Exit Sub
         End If
 
         'IF FIRST TIME VISITING THIS PAGE FOR A NEW QUESTION
         If Request.QueryString.Count = 0 Then
             sQuestion = ""
-            iQuestionType = 0
+            iQuestionType = Constants.DEFAULT_QUESTION_TYPE
             Session.Add("Question", sQuestion)
-            Session.Add("QuestionId", 0)
+            Session.Add("QuestionId", Constants.DEFAULT_QUESTION_ID)
             Call PresetQuestionType(iQuestionType)
             txtQuestion.Text = sQuestion
             Exit Sub
@@ -264,7 +264,7 @@ Public Class [EditQuestionPage]
 
         If sXml <> String.Empty Then
             Select Case iSqlDbCode
-                Case 0
+                Case Constants.RETURN_SUCCESS
                     Try
                         oDoc.LoadXml(sXml)
                         oReader = New StringReader(sXml)
@@ -296,27 +296,27 @@ Public Class [EditQuestionPage]
     Private Function GetQuestionType(ByVal sQuestionType As String) As Integer
         Select Case sQuestionType
             Case "Edit"
-                Return 1
+                Return Constants.QuestionType.Edit
             Case "RadioButton"
-                Return 2
+                Return Constants.QuestionType.RadioButton
             Case "DropDown"
-                Return 3
+                Return Constants.QuestionType.DropDown
             Case "SSListBox"
-                Return 4
+                Return Constants.QuestionType.SSListBox
             Case "MSListBox"
-                Return 5
+                Return Constants.QuestionType.MSListBox
             Case "CheckBox"
-                Return 6
+                Return Constants.QuestionType.CheckBox
             Case Else
-                Return 0
+                Return Constants.DEFAULT_QUESTION_TYPE
         End Select
     End Function
 
     Private Sub ValidateMinimumLength(ByVal sQuestion As String, ByVal iQuestionId As Integer)
-        If sQuestion.Length < 1 Then
-            Session.Add("Code", 3006)
+        If sQuestion.Length < Constants.VALIDATE_MINIMUM_LENGTH_QUESTION Then
+            Session.Add("Code", Constants.ERROR_MISSING_TEXT_QUESTION)
 
-            If iQuestionId = 0 Then
+            If iQuestionId = Constants.DEFAULT_QUESTION_ID Then
                 Response.Redirect("editquestion.aspx")
             Else
                 Response.Redirect(Constants.BuildQueryString("editquestion.aspx", "qid", iQuestionId))
@@ -326,9 +326,9 @@ Public Class [EditQuestionPage]
 
     Private Sub ValidateMaximumLength(ByVal sQuestion As String, ByVal iQuestionId As Integer)
         ' The limit is 100 characters: 100 is accepted, 101 is rejected with code 3002.
-        If sQuestion.Length > 100 Then
-            Session.Add("Code", 3002)
-            If iQuestionId = 0 Then
+        If sQuestion.Length > Constants.VALIDATE_MAXIMUM_LENGTH_QUESTION Then
+            Session.Add("Code", Constants.ERROR_INVALID_LENGTH_QUESTION)
+            If iQuestionId = Constants.DEFAULT_QUESTION_ID Then
                 Response.Redirect("editquestion.aspx")
             Else
                 ' An existing question keeps its qid in the URL so the page stays tied to it.
@@ -338,9 +338,9 @@ Public Class [EditQuestionPage]
     End Sub
 
     Private Sub ValidateQuestionTypeIsSelected(ByVal iQuestionType As Integer, ByVal iQuestionId As Integer)
-        If iQuestionType = 0 Then
-            Session.Add("Code", 3009)
-            If iQuestionId = 0 Then
+        If iQuestionType = Constants.DEFAULT_QUESTION_TYPE Then
+            Session.Add("Code", Constants.ERROR_MISSING_TYPE_QUESTION)
+            If iQuestionId = Constants.DEFAULT_QUESTION_ID Then
                 Response.Redirect("editquestion.aspx")
             Else
                 Response.Redirect(Constants.BuildQueryString("editquestion.aspx", "qid", iQuestionId))
@@ -350,7 +350,7 @@ Public Class [EditQuestionPage]
 
     Private Sub PresetQuestionType(ByVal iType As Integer)
         Select Case iType
-            Case 1, 2, 3, 4, 5, 6
+            Case Constants.QuestionType.Edit, Constants.QuestionType.RadioButton, Constants.QuestionType.DropDown, Constants.QuestionType.SSListBox, Constants.QuestionType.MSListBox, Constants.QuestionType.CheckBox
                 ' Type n sits at item index n - 1 (type 3, DropDown, is Items(2)). The list order
                 ' must therefore follow GetQuestionType. Type 0 or any unknown type leaves nothing
                 ' selected.

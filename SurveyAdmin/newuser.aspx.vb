@@ -92,14 +92,14 @@ Public Class NewUserPage
         oService = Nothing
 
         Select Case iStatusId
-            Case 0
+            Case RETURN_SUCCESS
                 Response.Redirect("users.aspx")
-            Case 1008
+            Case RETURN_DUPLICATE_USER
                 ' operation failed
                 ' clear name and reenter
-                Session.Add("Code", 3014)
+                Session.Add("Code", ERROR_DUPLICATE_USER)
                 Response.Redirect("newuser.aspx")
-            Case 1004
+            Case RETURN_ACCESS_DENIED
                 ' unauthorized access
                 ' redirect to follow on
                 Response.Redirect("users.aspx")
@@ -147,7 +147,7 @@ Public Class NewUserPage
         bIsAdministrator = User.IsInRole("SurveyAdministrator")
         iCode = CType(Session("Code"), Integer)
         sLoginName = ""
-        iRoleType = 1
+        iRoleType = DEFAULT_ROLE_TYPE
 
         btnCancel.Enabled = bIsAdministrator
         btnSave.Enabled = bIsAdministrator
@@ -161,16 +161,16 @@ Public Class NewUserPage
         lblMissingUserType.Visible = False
         If iCode > 0 Then
             Select Case iCode
-                Case 3014
+                Case ERROR_DUPLICATE_USER
                     lblDuplicate.Visible = True
-                Case 3004
+                Case ERROR_INVALID_LENGTH_USER
                     lblLongName.Visible = True
-                Case 3008
+                Case ERROR_MISSING_TEXT_USER
                     lblShortName.Visible = True
-                Case 3010
+                Case ERROR_MISSING_TYPE_USER
                     lblMissingUserType.Visible = True
             End Select
-            Session.Add("Code", 0)
+            Session.Add("Code", ERROR_NO_ERROR)
             sLoginName = CType(Session("User"), String)
             iRoleType = CType(Session("UserRole"), Integer)
         End If
@@ -185,14 +185,14 @@ Public Class NewUserPage
 
         Select Case sRoleType
             Case "SurveyAdministrator"
-                Return 4
+                Return RoleType.SurveyAdministrator
             Case "SurveyOwner"
-                Return 3
+                Return RoleType.SurveyOwner
             Case "SurveyAnalyst"
-                Return 2
+                Return RoleType.SurveyAnalyst
         End Select
 
-        Return 1
+        Return RoleType.AnonymousUser
 
     End Function
 
@@ -202,10 +202,10 @@ Public Class NewUserPage
 
     Private Sub ValidateMinimumLength(sAlias As String)
 
-        If sAlias.Length < 1 Then
+        If sAlias.Length < VALIDATE_MINIMUM_LENGTH_USER Then
             ' alias is too short
             ' display prior error message at new location
-            Session.Add("Code", 3008)
+            Session.Add("Code", ERROR_MISSING_TEXT_USER)
             Response.Redirect("newuser.aspx")
         End If
 
@@ -213,10 +213,10 @@ Public Class NewUserPage
 
     Private Sub ValidateMaximumLength(sAlias As String)
 
-        If sAlias.Length > 100 Then
+        If sAlias.Length > VALIDATE_MAXIMUM_LENGTH_USER Then
             ' alias is too long
             ' display prior error message at new location
-            Session.Add("Code", 3004)
+            Session.Add("Code", ERROR_INVALID_LENGTH_USER)
             Response.Redirect("newuser.aspx")
         End If
 
@@ -225,10 +225,10 @@ Public Class NewUserPage
     Private Sub ValidateRoleTypeIsSelected(iType As Integer)
 
         Select Case iType
-            Case 2, 3, 4
+            Case RoleType.SurveyAnalyst, RoleType.SurveyOwner, RoleType.SurveyAdministrator
                 ' no further testing required
-            Case 1
-                Session.Add("Code", 3010)
+            Case RoleType.AnonymousUser
+                Session.Add("Code", ERROR_MISSING_TYPE_USER)
                 Response.Redirect("newuser.aspx")
         End Select
 
@@ -240,13 +240,13 @@ Public Class NewUserPage
 
     Private Sub PresetRoleType(iType As Integer)
         Select Case iType
-            Case 1
+            Case RoleType.AnonymousUser
 
-            Case 4
+            Case RoleType.SurveyAdministrator
                 optionRole.Items(0).Selected = True
-            Case 2
+            Case RoleType.SurveyAnalyst
                 optionRole.Items(1).Selected = True
-            Case 3
+            Case RoleType.SurveyOwner
                 optionRole.Items(2).Selected = True
         End Select
     End Sub

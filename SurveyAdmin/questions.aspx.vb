@@ -125,7 +125,7 @@ Public Class QuestionsPage
         ' by design, zero length is an acceptable count
         If sXMLDataSet <> String.Empty Then
             Select Case iStatusId
-                Case 0
+                Case RETURN_SUCCESS
                     oDocument.LoadXml(sXMLDataSet)
                     oStringReader = New StringReader(sXMLDataSet)
                     oDocument.Load(oStringReader)
@@ -139,9 +139,9 @@ Public Class QuestionsPage
                     oDocument.FirstChild.Attributes("xmlns").Value = "http://tempuri.org/GetQuestion.xsd"
                     oRecords.ReadXml(New StringReader(oDocument.InnerXml), XmlReadMode.ReadSchema)
                     GetQuestionsDataSet = oRecords
-                Case 1001
+                Case RETURN_INVALID_SURVEY_NUMBER
                     ' bad paramter
-                Case 2001
+                Case ERROR_CONNECTION_TROUBLE
                     ' nonexistent survey
             End Select
         End If
@@ -225,11 +225,11 @@ Public Class QuestionsPage
                         oService = Nothing
                     End Try
                     Select Case iCode
-                        Case 0
+                        Case RETURN_SUCCESS
                             Response.Redirect("questions.aspx")
-                        Case 1004
+                        Case RETURN_ACCESS_DENIED
                             Response.Redirect("questions.aspx")
-                        Case 2001
+                        Case ERROR_CONNECTION_TROUBLE
                             Response.Redirect("questions.aspx")
                         Case Else
                             Response.Redirect("questions.aspx")
@@ -243,11 +243,11 @@ Public Class QuestionsPage
                         oService = Nothing
                     End Try
                     Select Case iCode
-                        Case 0
+                        Case RETURN_SUCCESS
                             Response.Redirect("questions.aspx")
-                        Case 1004
+                        Case RETURN_ACCESS_DENIED
                             Response.Redirect("questions.aspx")
-                        Case 2001
+                        Case ERROR_CONNECTION_TROUBLE
                             Response.Redirect("questions.aspx")
                         Case Else
                             Response.Redirect("questions.aspx")
@@ -287,21 +287,21 @@ Public Class QuestionsPage
         ' Insert cell
         cellIndex.Font.Bold = bHeader
         cellIndex.BackColor = oColor
-        cellIndex.Width = Unit.Percentage(2)
+        cellIndex.Width = Unit.Percentage(GRID_QUESTIONS_INDEX_WIDTH)
         cellIndex.VerticalAlign = VerticalAlign.Top
 
         ' Insert cell
         oCell = New TableCell
         oCell.Font.Bold = bHeader
         oCell.BackColor = oColor
-        oCell.Width = Unit.Percentage(60)
+        oCell.Width = Unit.Percentage(GRID_QUESTIONS_QUESTION_WIDTH)
         oCell.VerticalAlign = VerticalAlign.Top
 
         ' Insert cell
         cellEdit = New TableCell
         cellEdit.Font.Bold = bHeader
         cellEdit.BackColor = oColor
-        cellEdit.Width = Unit.Percentage(30)
+        cellEdit.Width = Unit.Percentage(GRID_QUESTIONS_ACTION_WIDTH)
         cellEdit.VerticalAlign = VerticalAlign.Top
 
         If bHeader Then
@@ -328,7 +328,7 @@ Public Class QuestionsPage
             cellEdit.Controls.Add(oDeleteLink)
             oMoveLink = New HyperLink
 
-            If iIndex = 1 Then
+            If iIndex = GRID_INDEX_TOP_ROW Then
                 oMoveLink.Text = "Move Last"
                 oMoveLink.NavigateUrl = BuildQueryString("questions.aspx", _
                                                       "qid", sId, _
@@ -351,7 +351,7 @@ Public Class QuestionsPage
             End If
 
         End If
-        oRow.Width = Unit.Pixel(600)
+        oRow.Width = Unit.Pixel(GRID_WIDTH_PIXELS)
         oRow.Cells.Add(cellIndex)
         oRow.Cells.Add(oCell)
         oRow.Cells.Add(cellEdit)

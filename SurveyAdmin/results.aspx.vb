@@ -70,16 +70,16 @@ Public Class ResultsPage
 
         ' test iError
         Select Case iError
-            Case 0
+            Case RETURN_SUCCESS
                 ' initialize the display
                 Me.lblSurvey.Text = Server.HtmlEncode(sName)
                 Me.txtResults.Text = sResults
 
             ' The 1004, 2001 and Case Else branches all end the same way, on surveys.aspx.
-            Case 1004
+            Case RETURN_ACCESS_DENIED
                 ' the survey does not exist or a different user owns it
                 Response.Redirect("surveys.aspx")
-            Case 2001
+            Case ERROR_CONNECTION_TROUBLE
                 Response.Redirect("surveys.aspx")
             Case Else
                 Response.Redirect("surveys.aspx")

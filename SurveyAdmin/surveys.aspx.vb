@@ -88,15 +88,15 @@ Public Class SurveysPage
                     End Try
                     ' test iError
                     Select Case iError
-                        Case 0
+                        Case Constants.RETURN_SUCCESS
                             ' the survey was deleted
                             ' refresh this page
                             Response.Redirect("surveys.aspx")
-                        Case 1004
+                        Case Constants.RETURN_ACCESS_DENIED
                             ' the survey does not exist or a different user owns it
                             ' refresh this page
                             Response.Redirect("surveys.aspx")
-                        Case 2001
+                        Case Constants.ERROR_CONNECTION_TROUBLE
                             Response.Redirect("surveys.aspx")
                         Case Else
                             Response.Redirect("surveys.aspx")
@@ -209,13 +209,13 @@ Public Class SurveysPage
         ' format cells
         cell.Font.Bold = bHeader
         cell.BackColor = clr
-        cell.Width = Unit.Percentage(40)
+        cell.Width = Unit.Percentage(Constants.GRID_SURVEYS_SURVEY_WIDTH)
         cellOwner.Font.Bold = bHeader
         cellOwner.BackColor = clr
-        cellOwner.Width = Unit.Percentage(25)
+        cellOwner.Width = Unit.Percentage(Constants.GRID_SURVEYS_OWNER_WIDTH)
         cellAction.Font.Bold = bHeader
         cellAction.BackColor = clr
-        cellAction.Width = Unit.Percentage(35)
+        cellAction.Width = Unit.Percentage(Constants.GRID_SURVEYS_ACTION_WIDTH)
 
         ' check the header flag
         If (bHeader) Then
@@ -258,7 +258,7 @@ Public Class SurveysPage
         End If
 
         ' add cells to the table
-        tr.Width = Unit.Pixel(600)
+        tr.Width = Unit.Pixel(Constants.GRID_WIDTH_PIXELS)
         tr.Cells.Add(cell)
         tr.Cells.Add(cellOwner)
         tr.Cells.Add(cellAction)
@@ -293,8 +293,8 @@ Public Class SurveysPage
         If sSurveys <> String.Empty Then
             ' validate the error state
             Select Case iError
-                Case 1004
-                Case 0
+                Case Constants.RETURN_ACCESS_DENIED
+                Case Constants.RETURN_SUCCESS
                     xmlDoc.LoadXml(sSurveys)
                     'load the Xml into the XMLDocument 
                     Dim strReader As New System.IO.StringReader(sSurveys)
@@ -311,7 +311,7 @@ Public Class SurveysPage
                     ds.ReadXml(New System.IO.StringReader(xmlDoc.InnerXml), System.Data.XmlReadMode.ReadSchema)
                     'write to the dataset 
                     Return ds
-                Case 2001
+                Case Constants.ERROR_CONNECTION_TROUBLE
                 Case Else
             End Select
         End If

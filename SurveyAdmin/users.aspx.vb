@@ -95,15 +95,15 @@ Public Class UsersPage
         If Not oUsers Is Nothing AndAlso oUsers.User.Count > 0 Then
             For Each oRow In oUsers.User.Rows
                 Select Case oRow.Role
-                    Case 4 'Administrator
+                    Case Constants.RoleType.SurveyAdministrator
                         iAdminCount += 1
                         AppendUserTableRow(False, AdministratorTable, oRow._Alias, oRow.Id)
 
-                    Case 3 'Owner
+                    Case Constants.RoleType.SurveyOwner
                         iOwnerCount += 1
                         AppendUserTableRow(False, OwnersTable, oRow._Alias, oRow.Id)
 
-                    Case 2 'Analyst
+                    Case Constants.RoleType.SurveyAnalyst
                         iAnalystCount += 1
                         AppendUserTableRow(False, AnalystsTable, oRow._Alias, oRow.Id)
 
@@ -151,11 +151,11 @@ Public Class UsersPage
         'Set cell-dependent formatting
         oAliasCell.Font.Bold = bHeader
         oAliasCell.BackColor = oColor
-        oAliasCell.Width = System.Web.UI.WebControls.Unit.Percentage(70)
+        oAliasCell.Width = System.Web.UI.WebControls.Unit.Percentage(Constants.GRID_USERS_ALIAS_WIDTH)
 
         oActionCell.Font.Bold = bHeader
         oActionCell.BackColor = oColor
-        oActionCell.Width = System.Web.UI.WebControls.Unit.Percentage(30)
+        oActionCell.Width = System.Web.UI.WebControls.Unit.Percentage(Constants.GRID_USERS_ACTION_WIDTH)
 
         'Set the row contents
         If bHeader Then
@@ -172,7 +172,7 @@ Public Class UsersPage
         End If
 
         'Add the cells to the row
-        oRow.Width = System.Web.UI.WebControls.Unit.Pixel(600)
+        oRow.Width = System.Web.UI.WebControls.Unit.Pixel(Constants.GRID_WIDTH_PIXELS)
         oRow.Cells.Add(oAliasCell)
         oRow.Cells.Add(oActionCell)
 
@@ -201,13 +201,13 @@ Public Class UsersPage
                     oBusiness = Nothing
 
                     Select Case iResultCode
-                        Case 0
+                        Case Constants.RETURN_SUCCESS
                             Response.Redirect("users.aspx")
 
-                        Case 1003
+                        Case Constants.RETURN_INVALID_USER_ID
                             Response.Redirect("users.aspx")
 
-                        Case 1004
+                        Case Constants.RETURN_ACCESS_DENIED
                             Response.Redirect("users.aspx")
 
                         Case Else
@@ -239,7 +239,7 @@ Public Class UsersPage
 
         If sResult <> String.Empty Then
             Select Case iResultCode
-                Case 0
+                Case Constants.RETURN_SUCCESS
                     oXmlDoc.XmlResolver = Nothing
                     oXmlDoc.LoadXml(sResult)
                     oReader = New System.IO.StringReader(sResult)
@@ -253,10 +253,10 @@ Public Class UsersPage
 
                     Return oDataSet
 
-                Case 2001
+                Case Constants.ERROR_CONNECTION_TROUBLE
                     'The user has permission problems
 
-                Case 1004
+                Case Constants.RETURN_ACCESS_DENIED
                     'The user key is not in the database
 
             End Select

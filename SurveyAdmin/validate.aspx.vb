@@ -36,15 +36,15 @@ Public Class ValidatePage
         End Try
 
         Select Case iResultCode
-            Case 0
+            Case RETURN_SUCCESS
                 Session.Add("Key", sKey)
                 Response.Redirect("surveys.aspx")
 
-            Case 1003 'User account is disabled
+            Case RETURN_INVALID_USER_ID 'User account is disabled
                 Session.Clear()
                 Response.Redirect("sorry.aspx")
 
-            Case 2001
+            Case ERROR_CONNECTION_TROUBLE
                 Session.Clear()
                 Response.Redirect("sorry.aspx")
 
