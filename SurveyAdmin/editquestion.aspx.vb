@@ -7,7 +7,7 @@ Imports System.IO
 ''' Create-or-edit page for one survey question. The question id, text and type are kept in session
 ''' between requests. Session "Code" carries a validation or duplicate error back to this page.
 ''' </summary>
-Public Class [EditQuestionPage]
+Public Class EditQuestionPage
     Inherits System.Web.UI.Page
 
     ''' <summary>
